@@ -1,0 +1,132 @@
+using CalmeNia.Classes.Logs;
+using CalmeNia.Entities;
+using CalmeNia.Entities.Response; 
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Net;
+using System.IO;
+using System.Xml.Serialization;
+using CalmeNia.Classes;
+
+namespace CalmeNia.Business.VerifyModules
+{
+    public class CheckUpdateProductsFile : CheckProductsBase
+    {
+        private readonly String FileFullName;
+        private readonly String UrlFile = "https://updates.example/Downloads/GaltaRel/Modulos.xml";
+
+        public CheckUpdateProductsFile()
+        { 
+            var RootFolder = Path.Combine(GlobalProperties.RootDownloadPath, "WebService");
+            if (!Directory.Exists(RootFolder))
+            {
+                Directory.CreateDirectory(RootFolder);
+            }
+
+            FileFullName = Path.Combine(RootFolder, "Modulos.xml");
+        }
+
+        public override List<Entities.Response.Product> GetProducts()
+        {
+            try
+            {
+                using (WebClient client = new WebClient())
+                {
+                    try
+                    {
+                        client.DownloadFile(UrlFile , FileFullName);
+                    }
+                    catch (Exception e)
+                    {
+                        FileLog.Save("Download Productos: " + e.Message +" | " + UrlFile + " | " + FileFullName);
+                    } 
+                }
+
+                //--- Deserealizar Archivo desde Disco
+                for (int i = 1; i <= 10;)
+                {
+                    try
+                    {
+                        using (StreamReader reader = new StreamReader(FileFullName))
+                        {
+                            XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Entities.Response.Product>));
+                            var data = (List<Entities.Response.Product>)xmlSerializer.Deserialize(reader);
+
+                            var result = new List<Entities.Response.Product>();
+                            foreach (var item in data.GroupBy(x => x.Name))
+                            {
+                                result.Add(item.First());
+                            }
+                            return result;
+                        }
+                    }
+                    catch (Exception)
+                    {
+                        i++;
+                        System.Threading.Thread.Sleep(1000);
+                    } 
+                }
+
+                throw new Exception("Se supero la cantidad de intentos");
+            }
+            catch (Exception)
+            {
+                throw;
+            } 
+        }
+        public Entities.Response.Product GetLastVersion(string productName)
+        {
+            List<Entities.Response.Product> data = null;
+
+            using (WebClient client = new WebClient())
+            {
+                try
+                {
+                    client.DownloadFile(UrlFile , FileFullName);
+                }
+                catch (Exception e)
+                {
+                    FileLog.Save("Download Productos: " + e.Message + " | " + UrlFile + " | " + FileFullName);
+                }
+            }
+
+            data = new List<Entities.Response.Product>();
+            using (StreamReader reader = new StreamReader(FileFullName))
+            {
+                XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Entities.Response.Product>));
+                 data = (List<Entities.Response.Product>)xmlSerializer.Deserialize(reader); 
+            }
+
+            var LastVersions = data.Where(x => x.Name.ToUpper().Equals(productName.ToUpper()))
+            .OrderBy(x => x.Version).ToList();
+
+            return ((LastVersions.Count > 1) ? LastVersions[LastVersions.Count - 2] : LastVersions[LastVersions.Count - 1]);
+        }
+        public Entities.Response.Product GetProduct(Module module)
+        {
+            List<Entities.Response.Product> data = null;
+
+            using (WebClient client = new WebClient())
+            {
+                try
+                {
+                    client.DownloadFile(UrlFile, FileFullName);
+                }
+                catch (Exception e)
+                {
+                    FileLog.Save("Download Productos: " + e.Message + " | " + UrlFile + " | " + FileFullName);
+                }
+            }
+
+            data = new List<Entities.Response.Product>();
+            using (StreamReader reader = new StreamReader(FileFullName))
+            {
+                XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Entities.Response.Product>));
+                data = (List<Entities.Response.Product>)xmlSerializer.Deserialize(reader);
+            }
+
+            return data.Find(x => x.Name.ToUpper().Equals(module.Name.ToUpper()) && x.Version.Equals(module.Version));
+        }
+    }
+}

@@ -1,0 +1,11 @@
+namespace CalmeNia.Enums
+{
+    /// <summary>
+    /// Kind of executable, either a plain program or a Windows service.
+    /// </summary>
+    public enum ExecutableType
+    {
+        Exe,
+        Service
+    }
+}

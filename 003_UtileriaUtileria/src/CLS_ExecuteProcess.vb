@@ -1,0 +1,96 @@
+Imports Utileria.Utileria.EntityObjects
+Imports Utileria.Utileria.BusinessLayer
+Namespace [Global]
+Public Class CLS_ExecuteProcess
+
+    Public Function ExecuteProcess(ByVal Title As String, ByVal Path As String, ByVal Parameters As String) As ProcessResult
+
+        Dim Resultado As ProcessResult = Nothing
+
+        Try
+
+            Resultado = New ProcessResult
+            Dim File = New IO.FileInfo(Path)
+            ' With no Title, the first entry returned by GetVersions is used.
+            Dim VersionesBin = GetVersions(Path)
+            Dim DllFile As String = String.Empty
+
+            If Not String.IsNullOrWhiteSpace(Title) Then
+                DllFile = IO.Path.Combine(File.DirectoryName, Title)
+            Else
+                If VersionesBin IsNot Nothing AndAlso VersionesBin.Count > 0 Then
+                    DllFile = VersionesBin.Item(0).FileName
+                End If
+            End If
+            ' Falls back to Path itself. DllFile is only checked for existence below; the load
+            ' uses Path.
+            If String.IsNullOrWhiteSpace(DllFile) Then
+                DllFile = File.FullName
+            End If
+
+
+            If Not IO.File.Exists(DllFile) Then
+                Throw New Exception("El archivo DLL especificado no existe")
+            End If
+
+            If String.IsNullOrWhiteSpace(Parameters) Then
+                Throw New Exception("No se recibieron los parámetros para la ejecución")
+            End If
+
+            '-----------------------------------------
+            Dim AppName = IO.Path.GetFileName(Path)
+
+            Dim ProcessResult As Object = Nothing
+            ' Loaded in-process; disposal does not unload the assembly.
+            Using AssemblyManager = New CLS_AssemblyManager
+                AssemblyManager.LoadAssembly(Path)
+                ProcessResult = AssemblyManager.ExecuteOption(String.Empty, Parameters)
+            End Using
+
+            ' A Nothing result counts as success and leaves every field at its default.
+            If ProcessResult IsNot Nothing Then
+                Dim Tipo = ProcessResult.GetType
+                ' An empty string means success; any other text is raised as the error message.
+                If Tipo Is GetType(String) Then
+                    Resultado.StringType = ProcessResult
+                    If Not String.IsNullOrWhiteSpace(ProcessResult) Then
+                        Throw New Exception(ProcessResult.ToString.Trim)
+                    End If
+                ElseIf Tipo Is GetType(Boolean) Then
+                    Resultado.BoolType = ProcessResult
+                    If Not ProcessResult Then
+                        Throw New Exception("El proceso no se ejecutó correctamente.")
+                    End If
+                ElseIf Tipo.FullName = GetType(Response).FullName Then
+                    ' Serializing and deserializing copies the value into the Response type known
+                    ' here.
+                    Dim Response = CType(DeserializeObject(SerializeObject(ProcessResult), GetType(Response)), Response)
+                    Resultado.ResponseType = Response
+                    If Not Response.OK Then
+                        If String.IsNullOrWhiteSpace(Response.Description) Then
+                            Throw New Exception("Error desconocido.")
+                        Else
+                            Throw New Exception(Response.Description.Trim)
+                        End If
+                    End If
+
+                ElseIf IsNumeric(ProcessResult) Then
+                    'Para los que usan números
+                    Resultado.intType = ProcessResult
+                    If ProcessResult <> 0 Then
+                        Throw New Exception(String.Format("El proceso no se ejecutó correctamente. código de error: {0}", ProcessResult))
+                    End If
+                Else
+                    Throw New Exception(String.Format("Respuesta desconocida: {0}", ProcessResult.ToString))
+                End If
+            End If
+
+
+            Return Resultado
+        Catch ex As Exception
+            Throw ex
+        End Try
+    End Function
+
+End Class
+End Namespace
