@@ -10,7 +10,7 @@ using System.IO;
 using System.IO.Compression;
 using System.Linq;
 using System.ServiceProcess;
-using Utileria.Utileria.BusinessLayer;
+using Utileria.Utileria.Global;
 
 namespace CalmeNia.Business.ModulesUpdate
 {

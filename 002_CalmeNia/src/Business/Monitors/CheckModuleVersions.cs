@@ -170,7 +170,7 @@ namespace CalmeNia.Business.Monitors
         /// </summary>
         private bool HasPermission(string license, ProductInDisk productInDisk)
         {
-            Service wUpdateProduct = new Service();
+            ServiceProducts.Service wUpdateProduct = new ServiceProducts.Service();
             wUpdateProduct.AuthSoapHdValue = new AuthSoapHd()
             {
                 UserName = "<SERVICE_USERNAME>",

@@ -14,7 +14,7 @@ namespace CalmeNia.Business.VerifyModules
     public class CheckUpdateProductsFile : CheckProductsBase
     {
         private readonly String FileFullName;
-        private readonly String UrlFile = "https://updates.example/Downloads/GaltaRel/Modulos.xml";
+        private readonly String UrlFile = Properties.Settings.Default.ModulosUrl;
 
         public CheckUpdateProductsFile()
         { 
