@@ -70,6 +70,7 @@ namespace CalmeNia.Business.Monitors
 
                                 ZipFile.ExtractToDirectory(destinationFullName, filesPath);
                                 productInDisk.IsExtracted = true;
+                                ProductsInDiskRepository.Save(productsInDisks, license);
                             }
 
                             var Instances_ = save.Deserialize();
@@ -116,7 +117,7 @@ namespace CalmeNia.Business.Monitors
                                         if (DataNoti.Any())
                                             foreach (var iModule in iInstance.Modules)
                                             {
-                                                var noti = DataNoti.Find(x => x.ModuleName.Equals(iModule.Name));
+                                                var noti = DataNoti.Find(x => x.ModuleName.Equals(module.Name));
                                                 if (noti != null)
                                                 {
                                                     DataNoti.Remove(noti);
