@@ -36,6 +36,8 @@ namespace CalmeNia.Tests
 
         public static Served Files(string folder) => new Served("-m http.server {0} --bind 127.0.0.1", folder);
 
+        public static Served ProductsService() => new Served("ProductsService.py {0}", AppDomain.CurrentDomain.BaseDirectory);
+
         public void Dispose()
         {
             process.Kill();
@@ -59,6 +61,17 @@ namespace CalmeNia.Tests
         public static string NewFolder()
         {
             return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName;
+        }
+
+        public static void WaitFor(Func<bool> done)
+        {
+            for (int i = 0; i < 600 && !Passes(done); i++)
+                Thread.Sleep(100);
+        }
+
+        private static bool Passes(Func<bool> done)
+        {
+            try { return done(); } catch (Exception) { return false; }
         }
 
         public static void Write<T>(string path, T value)
