@@ -60,13 +60,13 @@ namespace GaltaRel
                             else
                             {
                                 // A module with no stored entry for its licence gets a placeholder
-                                // set to Apply. It is marked InMemory so that Save does not
+                                // set to UPDATED. It is marked InMemory so that Save does not
                                 // persist it.
                                 iModule.UpdateNotificationInfo = new UpdateNotificationInfo()
                                 {
                                     License = iInstance.License,
                                     ModuleName = iModule.Name,
-                                    NotificationStatus = NotificationStatus.Apply,
+                                    NotificationStatus = NotificationStatus.UPDATED,
                                     InMemory = true,
                                     Message = "Módulo actualizado"
                                 };
@@ -324,9 +324,9 @@ namespace GaltaRel
                 }
 
 
-                // Apply rows use the combo that keeps every enum value, set read-only, so the
+                // UPDATED rows use the combo that keeps every enum value, set read-only, so the
                 // status is shown but cannot be changed.
-                if ((NotificationStatus)value == NotificationStatus.Apply)
+                if ((NotificationStatus)value == NotificationStatus.UPDATED)
                 {
                     e.RepositoryItem = NotificationStatusUpdateRepositoryItemImageComboBox;
                     e.RepositoryItem.ReadOnly = true;
