@@ -125,14 +125,15 @@ namespace DevExpress.XtraGrid.Views.Grid
         public object GetRowCellValue(int rowHandle, string fieldName) => Value(rows[rowHandle], fieldName);
 
         /// <summary>
-        /// Lists the rows, sorted by SortInfo, in the visible columns; keeps the focused position.
+        /// Lists the rows, sorted by SortInfo (the first entry first), in the visible columns; keeps
+        /// the focused position.
         /// </summary>
         internal void Show(IEnumerable items)
         {
             loading = true;
             int focused = Grid.CurrentRow?.Index ?? 0;
             rows = items?.Cast<object>().ToList() ?? new List<object>();
-            foreach (var sort in SortInfo.Where(x => x.SortOrder != ColumnSortOrder.None))
+            foreach (var sort in Enumerable.Reverse(SortInfo).Where(x => x.SortOrder != ColumnSortOrder.None))
                 rows = (sort.SortOrder == ColumnSortOrder.Ascending ? rows.OrderBy(x => Value(x, sort.Column.FieldName)) : rows.OrderByDescending(x => Value(x, sort.Column.FieldName))).ToList();
 
             var columns = Columns.Where(x => x.Visible).OrderBy(x => x.VisibleIndex).ToList();
