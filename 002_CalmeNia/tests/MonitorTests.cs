@@ -145,8 +145,8 @@ namespace CalmeNia.Tests
             // The service may have ended by itself: TaskService ends the process here (no Task Scheduler).
             foreach (var service in Process.GetProcesses().Where(x => File.Exists(lockFile) && x.Id.ToString() == File.ReadAllText(lockFile).Trim()))
             {
-                Process.Start("kill", service.Id.ToString()).WaitForExit();
-                service.WaitForExit();
+                service.Kill();
+                Updater.WaitFor(() => Process.GetProcesses().All(x => x.Id != service.Id));
             }
 
             var text = File.ReadAllText(script);

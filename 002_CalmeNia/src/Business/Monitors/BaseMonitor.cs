@@ -22,10 +22,17 @@ namespace CalmeNia.Business.Monitors
             _Timer = new Timer(Run, null, 0, Timeout.Infinite);
         }
 
+        /// <summary>
+        /// Ends the cycle; a pass that is running is waited for.
+        /// </summary>
         public void Stop()
         {
             Status = MonitorStatus.STOPED;
-            _Timer?.Dispose();
+            using (var passEnded = new ManualResetEvent(false))
+            {
+                if (_Timer != null && _Timer.Dispose(passEnded))
+                    passEnded.WaitOne();
+            }
         }
 
         protected virtual void Process()
