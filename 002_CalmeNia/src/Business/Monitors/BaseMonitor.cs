@@ -19,7 +19,8 @@ namespace CalmeNia.Business.Monitors
         public void Start()
         {
             Status = MonitorStatus.RUNNING;
-            _Timer = new Timer(Run, null, 0, Timeout.Infinite);
+            _Timer = new Timer(Run, null, Timeout.Infinite, Timeout.Infinite);
+            _Timer.Change(0, Timeout.Infinite);
         }
 
         /// <summary>
