@@ -21,13 +21,14 @@ namespace GaltaRel.Tests
     /// </summary>
     public sealed class WindowTests : IDisposable
     {
+        private static readonly string Folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Minetra", "Updater");
+
         private readonly FormMain form;
 
         public WindowTests()
         {
-            var folder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Minetra", "Updater");
-            if (Directory.Exists(folder))
-                Directory.Delete(folder, true);
+            if (Directory.Exists(Folder))
+                Directory.Delete(Folder, true);
 
             new Instances().Save(new List<Instance>
             {
@@ -152,7 +153,7 @@ namespace GaltaRel.Tests
             // What Guardar calls: the installations and, per licence, the notices not InMemory.
             Field<Instances>("instances").Save(Field<List<Instance>>("installations"));
             Field<UpdateNotification>("UpdateNotificationBAL").Save(modules.Select(x => x.UpdateNotificationInfo).Where(x => !x.InMemory).ToList(), "LIC-2");
-            Assert.DoesNotContain("UpdateNotificationInfo", File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Minetra", "Updater", "Installations.xml")));
+            Assert.DoesNotContain("UpdateNotificationInfo", File.ReadAllText(Path.Combine(Folder, "Installations.xml")));
             Assert.Equal(NotificationStatus.APPROVED, new UpdateNotification().Deserialize("LIC-2").Single().NotificationStatus);
         }
 
