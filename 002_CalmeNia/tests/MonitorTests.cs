@@ -73,7 +73,7 @@ namespace CalmeNia.Tests
             var nomina = new Module { Name = "Nomina", Version = "1.0.0", ProcessStatus = ProcessStatus.STOPED, FilesPath = stopped, Executables = { new Executable { Name = "Nomina", ExecutableType = ExecutableType.Exe } } };
             var bancos = new Module { Name = "Bancos", Version = "1.0.0", ProcessStatus = ProcessStatus.STOPED };
             var running = new Module { Name = "Nomina", Version = "1.0.0", ProcessStatus = ProcessStatus.RUNNING, FilesPath = Updater.NewFolder() };
-            new Instances().Save(new List<Instance> { Installation("Matriz", bancos, nomina), Installation("Sucursal", running) });
+            new Instances().Save(new List<Instance> { Installation("Matriz", bancos, nomina), Installation("Sucursal", running), Installation("Bodega", new Module { Name = "Bancos", Version = "1.0.0" }) });
             new UpdateNotification().Save(new[] { "Bancos", "Nomina" }.Select(x => new UpdateNotificationInfo { License = "LIC-1", ModuleName = x, NotificationStatus = NotificationStatus.APPROVED }).ToList(), "LIC-1");
 
             var folder = Updater.NewFolder();
@@ -112,6 +112,18 @@ namespace CalmeNia.Tests
             Assert.Equal("Bancos", new UpdateNotification().Deserialize("LIC-1").Single().ModuleName);
             Assert.Equal(ProcessStatus.UPDATE, installations[1].Modules[0].ProcessStatus);
             Assert.False(File.Exists(Path.Combine(installations[1].Modules[0].FilesPath, "Nomina.exe")));
+
+            // Once Sucursal stops, a pass updates it, and the next clears HasUpdate though Bodega lacks Nomina.
+            Assert.True(new ProductsInDisk().Deserialize("LIC-1").Single().HasUpdate);
+            installations[1].Modules[0].ProcessStatus = ProcessStatus.STOPED;
+            new Instances().Save(installations);
+            var again = new CheckUpdateModule { Interval = TimeSpan.FromMilliseconds(200) };
+            again.Start();
+            Updater.WaitFor(() => Updater.Read(Path.Combine(Updater.Folder, "ProductsByLicense", "LIC-1", "Productos_Instalados.xml")).Contains("<HasUpdate>false</HasUpdate>"));
+            again.Stop();
+            var sucursal = new Instances().Deserialize()[1].Modules[0];
+            Assert.Equal("UPDATED 1.1.0", $"{sucursal.ProcessStatus} {sucursal.Version}");
+            Assert.False(new ProductsInDisk().Deserialize("LIC-1").Single().HasUpdate);
         }
 
         [Fact]

@@ -74,6 +74,15 @@ namespace CalmeNia.Tests
             try { return done(); } catch (Exception) { return false; }
         }
 
+        /// <summary>
+        /// A file's text, read without keeping out a pass that writes it.
+        /// </summary>
+        public static string Read(string path)
+        {
+            using (var reader = new StreamReader(new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
+                return reader.ReadToEnd();
+        }
+
         public static void Write<T>(string path, T value)
         {
             using (var writer = new StreamWriter(path))

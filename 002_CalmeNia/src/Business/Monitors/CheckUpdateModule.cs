@@ -133,7 +133,7 @@ namespace CalmeNia.Business.Monitors
                                 }
                             }
 
-                            if (Instances_.Count == downloadedAll.Count(x => x))
+                            if (downloadedAll.Count == downloadedAll.Count(x => x))
                             {
                                 productInDisk.HasUpdate = false;
                             }
