@@ -34,8 +34,9 @@ namespace GaltaRel.Tests
             {
                 new Instance { License = "LIC-2", NameInstallation = "Sucursal", FolderPathInstallation = "/opt/sucursal",
                     Modules = { new Module { Name = "Nomina", Version = "1.0.0", FilesPath = "/opt/sucursal/nomina" }, new Module { Name = "Bancos", Version = "2.0.0" } } },
-                new Instance { License = "LIC-1", NameInstallation = "Matriz", FolderPathInstallation = "/opt/matriz" },
+                new Instance { License = "LIC-1", NameInstallation = "Matriz", FolderPathInstallation = "/opt/matriz", Modules = { new Module { Name = "Contabilidad", Version = "3.0.0" } } },
             });
+            new UpdateNotification().Save(new List<UpdateNotificationInfo> { new UpdateNotificationInfo { License = "LIC-1", ModuleName = "Contabilidad", NotificationStatus = NotificationStatus.APPROVED, Message = "Actualización disponible" } }, "LIC-1");
             new UpdateNotification().Save(new List<UpdateNotificationInfo> { new UpdateNotificationInfo { License = "LIC-2", ModuleName = "Nomina", NotificationStatus = NotificationStatus.PENDING, Message = "Actualización disponible" } }, "LIC-2");
 
             form = new FormMain();
@@ -90,7 +91,9 @@ namespace GaltaRel.Tests
         public void Opening_ListsTheInstallationsByLicenceWithTheirModulesAndNotices()
         {
             Assert.Equal(new[] { "Matriz|/opt/matriz|LIC-1", "Sucursal|/opt/sucursal|LIC-2" }, Rows(Installations));
-            Assert.Empty(Rows(Modules));
+            // The installation focused at opening shows its modules' actions and choices at once.
+            Assert.Equal(new[] { "Contabilidad|3.0.0||Actualización disponible|Actualizar" }, Rows(Modules));
+            Assert.Equal(new[] { "Pendiente", "Actualizar", "Descartar" }, ((DataGridViewComboBoxCell)Modules.Rows[0].Cells[4]).Items.Cast<string>());
 
             Focus(1);
             Assert.Equal(new[] { "Nomina|1.0.0|/opt/sucursal/nomina|Actualización disponible|Pendiente", "Bancos|2.0.0||Módulo actualizado|Actualizado" }, Rows(Modules));

@@ -236,8 +236,20 @@ namespace DevExpress.XtraGrid
         public List<BaseView> ViewCollection { get; } = new List<BaseView>();
 
         private GridView Main => (GridView)MainView;
+        private Action showLevel;
 
         public void BeginInit() { }
+
+        /// <summary>
+        /// Fills the level view again when the grid is shown: its editors may have got their items
+        /// since the last fill.
+        /// </summary>
+        protected override void OnVisibleChanged(EventArgs e)
+        {
+            base.OnVisibleChanged(e);
+            if (Visible)
+                showLevel?.Invoke();
+        }
 
         /// <summary>
         /// Puts the main view above and the level's view below, and follows the DataSource's
@@ -251,11 +263,12 @@ namespace DevExpress.XtraGrid
             {
                 var detail = (GridView)level.LevelTemplate;
                 Panel2.Controls.Add(detail.Grid);
-                Main.Grid.CurrentCellChanged += (sender, e) =>
+                showLevel = () =>
                 {
                     var focused = Main.GetFocusedRow();
                     detail.Show((IEnumerable)focused?.GetType().GetProperty(level.RelationName).GetValue(focused));
                 };
+                Main.Grid.CurrentCellChanged += (sender, e) => showLevel();
             }
 
             if (DataSource is IBindingList list)
