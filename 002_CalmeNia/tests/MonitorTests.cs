@@ -97,7 +97,7 @@ namespace CalmeNia.Tests
                 }, "LIC-1");
                 var monitor = new CheckUpdateModule();
                 monitor.Start();
-                Updater.WaitFor(() => new Instances().Deserialize()[1].Modules[0].ProcessStatus == ProcessStatus.UPDATE);
+                Updater.WaitFor(() => Updater.Read(Path.Combine(Updater.Folder, "Installations.xml")).Contains("<ProcessStatus>UPDATE</ProcessStatus>"));
                 monitor.Stop();
             }
 
@@ -134,7 +134,7 @@ namespace CalmeNia.Tests
             var monitor = new CheckUpdateService { Interval = TimeSpan.FromMilliseconds(200) };
             monitor.Start();
 
-            Updater.WaitFor(() => File.ReadAllText(Path.Combine(Updater.Folder, "Logs", "GaltaRelService.log")).Contains("CheckUpdateService"));
+            Updater.WaitFor(() => Updater.Read(Path.Combine(Updater.Folder, "Logs", "GaltaRelService.log")).Contains("CheckUpdateService"));
             Assert.Equal(ServiceStatus.RUNNING, GlobalProperties.ServiceStatus);
 
             new ProductsInDisk().Save(new List<ProductInDisk> { new ProductInDisk { Name = "GaltaRel", Version = "1.0.0.1" } });
