@@ -166,7 +166,8 @@ namespace GaltaRel.Tests
             Assert.True(File.Exists(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "GaltaRelService.exe.config")));
             Assert.False(ServiceManager.IsServiceInstalled());
 
-            // The service's exe is found beside the window; there is no cmd.exe to run sc.
+            // The service's exe is found beside the window, on a second try too; there is no cmd.exe to run sc.
+            Assert.IsType<System.ComponentModel.Win32Exception>(Record.Exception(() => ServiceManager.InstallService()));
             Assert.IsType<System.ComponentModel.Win32Exception>(Record.Exception(() => ServiceManager.InstallService()));
             Assert.Contains("no está instalado", Record.Exception(() => ServiceManager.StartService()).Message);
             Assert.Contains("no está instalado", Record.Exception(() => ServiceManager.StopService()).Message);

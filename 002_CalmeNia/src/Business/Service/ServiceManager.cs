@@ -21,32 +21,35 @@ namespace CalmeNia.Business.Service
                     throw new Exception("El servicio de GaltaRelService ya está instalado en su sistema.");
                 }
 
+                string serviceExe;
                 if (string.IsNullOrWhiteSpace(servicePath))
                 {
-                    servicePath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, _ServiceExe);
+                    serviceExe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, _ServiceExe);
                 }
                 else
                 {
-                    servicePath = Path.Combine(servicePath, _ServiceExe);
+                    serviceExe = Path.Combine(servicePath, _ServiceExe);
                 }
 
-                if (!File.Exists(servicePath))
+                if (!File.Exists(serviceExe))
                 {
                     throw new Exception("No se encontró GaltaRelService.exe reinstale o actualice a una versión mas actual.");
                 }
 
-                Process process = new Process()
+                using (Process process = new Process()
                 {
                     StartInfo = new ProcessStartInfo
                     {
                         WindowStyle = ProcessWindowStyle.Hidden,
                         FileName = "cmd.exe",
-                        Arguments = $"/C sc create {ServiceName} binpath=\"{servicePath}\" start=auto displayname=\"Servicio de actualización de Minetra",
+                        Arguments = $"/C sc create {ServiceName} binpath= \"{serviceExe}\" start= auto displayname= \"Servicio de actualización de Minetra\"",
                         Verb = "runas"
                     }
-                };
-                process.Start();
-                process.WaitForExit();
+                })
+                {
+                    process.Start();
+                    process.WaitForExit();
+                }
 
                 if (!IsServiceInstalled())
                 {
@@ -68,7 +71,7 @@ namespace CalmeNia.Business.Service
                     throw new Exception("El servicio de GaltaRelService no está instalado en su sistema.");
                 }
 
-                Process process = new Process()
+                using (Process process = new Process()
                 {
                     StartInfo = new ProcessStartInfo
                     {
@@ -77,9 +80,11 @@ namespace CalmeNia.Business.Service
                         Arguments = $"/C sc delete {ServiceName}",
                         Verb = "runas"
                     }
-                };
-                process.Start();
-                process.WaitForExit();
+                })
+                {
+                    process.Start();
+                    process.WaitForExit();
+                }
 
                 if (IsServiceInstalled())
                 {
@@ -101,7 +106,7 @@ namespace CalmeNia.Business.Service
                     throw new Exception("El servicio de GaltaRelService no está instalado en su sistema.");
                 }
 
-                Process process = new Process()
+                using (Process process = new Process()
                 {
                     StartInfo = new ProcessStartInfo
                     {
@@ -110,9 +115,11 @@ namespace CalmeNia.Business.Service
                         Arguments = $"/C sc start {ServiceName}",
                         Verb = "runas"
                     }
-                };
-                process.Start();
-                process.WaitForExit();
+                })
+                {
+                    process.Start();
+                    process.WaitForExit();
+                }
             }
             catch (Exception e)
             {
@@ -129,7 +136,7 @@ namespace CalmeNia.Business.Service
                     throw new Exception("El servicio de GaltaRelService no está instalado en su sistema.");
                 }
 
-                Process process = new Process()
+                using (Process process = new Process()
                 {
                     StartInfo = new ProcessStartInfo
                     {
@@ -138,9 +145,11 @@ namespace CalmeNia.Business.Service
                         Arguments = $"/C sc stop {ServiceName}",
                         Verb = "runas"
                     }
-                };
-                process.Start();
-                process.WaitForExit();
+                })
+                {
+                    process.Start();
+                    process.WaitForExit();
+                }
             }
             catch (Exception e)
             {
@@ -157,8 +166,8 @@ namespace CalmeNia.Business.Service
                     throw new Exception("El servicio de GaltaRelService no está instalado en su sistema.");
                 }
 
-                var sc = new ServiceController(ServiceName);
-                return sc.Status == ServiceControllerStatus.Running;
+                using (var sc = new ServiceController(ServiceName))
+                    return sc.Status == ServiceControllerStatus.Running;
             }
             catch (Exception e)
             {
@@ -175,8 +184,8 @@ namespace CalmeNia.Business.Service
                     throw new Exception("El servicio de GaltaRelService no está instalado en su sistema.");
                 }
 
-                var sc = new ServiceController(ServiceName);
-                return sc.Status == ServiceControllerStatus.Stopped;
+                using (var sc = new ServiceController(ServiceName))
+                    return sc.Status == ServiceControllerStatus.Stopped;
             }
             catch (Exception e)
             {
@@ -188,8 +197,10 @@ namespace CalmeNia.Business.Service
         {
             try
             {
-                var sc = new ServiceController(ServiceName);
-                var status = sc.Status;
+                using (var sc = new ServiceController(ServiceName))
+                {
+                    var status = sc.Status;
+                }
 
                 return true;
             }
