@@ -22,6 +22,7 @@ namespace CalmeNia.Tests
                 new Product { Name = "Nomina", Version = "1.2.0" },
                 new Product { Name = "Nomina", Version = "1.1.0" },
                 new Product { Name = "Bancos", Version = "2.0.0", ExecuteCHK = true },
+                new Product { Name = "Bancos", Version = "10.0.0" },
             });
 
             using (var served = Served.Files(folder))
@@ -30,7 +31,9 @@ namespace CalmeNia.Tests
                 var catalog = new CheckUpdateProductsFile();
 
                 Assert.Equal(new[] { "Nomina 1.0.0", "Bancos 2.0.0" }, catalog.GetProducts().Select(x => x.Name + " " + x.Version));
-                Assert.Equal("1.1.0", catalog.GetLastVersion("NOMINA").Version);
+                Assert.Equal("1.2.0", catalog.GetLastVersion("NOMINA").Version);
+                Assert.Equal("10.0.0", catalog.GetLastVersion("Bancos").Version);
+                Assert.Null(catalog.GetLastVersion("Almacen"));
                 Assert.True(catalog.GetProduct(new Module { Name = "bancos", Version = "2.0.0" }).ExecuteCHK);
                 Assert.Null(catalog.GetProduct(new Module { Name = "Bancos", Version = "1.0.0" }));
             }

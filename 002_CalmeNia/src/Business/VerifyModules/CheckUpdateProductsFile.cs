@@ -99,9 +99,9 @@ namespace CalmeNia.Business.VerifyModules
             }
 
             var LastVersions = data.Where(x => x.Name.ToUpper().Equals(productName.ToUpper()))
-            .OrderBy(x => x.Version).ToList();
+            .OrderBy(x => new Version(x.Version)).ToList();
 
-            return ((LastVersions.Count > 1) ? LastVersions[LastVersions.Count - 2] : LastVersions[LastVersions.Count - 1]);
+            return LastVersions.LastOrDefault();
         }
         public Entities.Response.Product GetProduct(Module module)
         {
