@@ -82,7 +82,11 @@ namespace CalmeNia.Tests
                 using (var writer = new StreamWriter(zip.CreateEntry("Nomina.exe").Open()))
                     writer.Write("1.1.0");
                 zip.CreateEntryFromFile(GetType().Assembly.Location, "NominaCore.dll");
+                zip.CreateEntryFromFile(GetType().Assembly.Location, "Idiomas/NominaCore.dll");
             }
+            // An earlier update left a subfolder where the zip is extracted.
+            Directory.CreateDirectory(Path.Combine(GlobalProperties.RootDownloadPath, "Nomina", "Idiomas"));
+            File.WriteAllText(Path.Combine(GlobalProperties.RootDownloadPath, "Nomina", "Idiomas", "NominaCore.dll"), "1.0.0");
 
             using (var served = Served.Files(folder))
             {

@@ -289,8 +289,7 @@ namespace CalmeNia.Business.ModulesUpdate
                     var ServiceRegister = Registry.GetValue(wPath + @"\" + servicio.ServiceName, wPathKey, null);
                     var servicePath = ServiceRegister?.ToString();
 
-                    // A service with no ImagePath gives null here, and the call throws.
-                    if (servicePath.Equals(path))
+                    if (path.Equals(servicePath))
                     {
                         service = servicio;
                         break;

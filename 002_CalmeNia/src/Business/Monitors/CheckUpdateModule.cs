@@ -46,7 +46,7 @@ namespace CalmeNia.Business.Monitors
                                 {
                                     client.DownloadFileCompleted += new System.ComponentModel.AsyncCompletedEventHandler(Client_DownloadFileCompleted);
                                     client.DownloadProgressChanged += new DownloadProgressChangedEventHandler(Client_DownloadProgressChanged);
-                                    client.DownloadFile(productInDisk.DownloadURL, destinationFullName);
+                                    client.DownloadFileTaskAsync(productInDisk.DownloadURL, destinationFullName).GetAwaiter().GetResult();
 
                                     productInDisk.IsDownload = true;
                                 }
@@ -66,6 +66,10 @@ namespace CalmeNia.Business.Monitors
                                 foreach (string file in Directory.GetFiles(filesPath))
                                 {
                                     File.Delete(file);
+                                }
+                                foreach (string folder in Directory.GetDirectories(filesPath))
+                                {
+                                    Directory.Delete(folder, true);
                                 }
 
                                 ZipFile.ExtractToDirectory(destinationFullName, filesPath);
