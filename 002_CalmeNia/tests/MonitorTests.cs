@@ -151,24 +151,38 @@ namespace CalmeNia.Tests
         public void Service_StartedByMonoService_WritesTheSelfUpdateScript()
         {
             new ProductsInDisk().Save(new List<ProductInDisk> { new ProductInDisk { Name = "GaltaRel", Version = "9.0.0.0" } });
-            var script = Path.Combine(Path.GetTempPath(), "Minetra", "Scripts", "StartGaltaRelService.vbs");
-            File.Delete(script);
             var bin = AppDomain.CurrentDomain.BaseDirectory;
-            var lockFile = Path.Combine(Updater.NewFolder(), "service.lock");
+            var script = Path.Combine(bin, "Scripts", "StartGaltaRelService.vbs");
+            var log = Path.Combine(Updater.Folder, "Logs", "UpdateService.log");
 
+            // A script that cannot be written is not scheduled.
+            File.Delete(script);
+            Directory.CreateDirectory(script);
+            RunService(bin, log, "Create Scripts...");
+            Directory.Delete(script);
+            Assert.DoesNotContain("Create Schedule Task...", File.ReadAllText(log));
+
+            File.Delete(log);
+            RunService(bin, log, "Create Schedule Task...");
+            var text = File.ReadAllText(script);
+            Assert.Contains("sc stop \"\"GaltaRelService\"\"", text);
+            Assert.Contains($"\"{Path.Combine(GlobalProperties.RootDownloadPath, "GaltaRel")}\\*\", \"{bin}\"", text);
+            // There is no Task Scheduler here, so nothing would start the service again: it is not stopped.
+            Assert.DoesNotContain("Stop Service...", File.ReadAllText(log));
+        }
+
+        private static void RunService(string bin, string log, string step)
+        {
+            var lockFile = Path.Combine(Updater.NewFolder(), "service.lock");
             Process.Start("mono-service", $"-l:{lockFile} -d:{bin} GaltaRelService.exe").WaitForExit();
-            Updater.WaitFor(() => File.ReadAllText(script).Contains("GaltaRelService"));
+            Updater.WaitFor(() => Updater.Read(log).Contains(step));
+            System.Threading.Thread.Sleep(2000);
             // The service may have ended by itself: TaskService ends the process here (no Task Scheduler).
             foreach (var service in Process.GetProcesses().Where(x => File.Exists(lockFile) && x.Id.ToString() == File.ReadAllText(lockFile).Trim()))
             {
                 service.Kill();
                 Updater.WaitFor(() => Process.GetProcesses().All(x => x.Id != service.Id));
             }
-
-            var text = File.ReadAllText(script);
-            Assert.Contains("sc stop \"\"GaltaRelService\"\"", text);
-            Assert.Contains($"\"{Path.Combine(GlobalProperties.RootDownloadPath, "GaltaRel")}\\*\", \"{bin}\"", text);
-            Assert.Contains("Stop Service...", File.ReadAllText(Path.Combine(Updater.Folder, "Logs", "UpdateService.log")));
         }
     }
 }

@@ -26,10 +26,10 @@ namespace CalmeNia.Business.AutoUpdate
         {
             serviceName = GlobalProperties.ServiceName;
             scheduleTaskName = "Start" + serviceName;
-            // Scripts live under the per-user temp folder, so the path depends on the account the
-            // service runs as.
-            string localPath = Path.GetTempPath();
-            pathScripts = Path.Combine(localPath, "Minetra", "Scripts");
+            // Scripts live beside the service's own files, where only those who may change the
+            // service can write; the task runs them with the highest privileges.
+            string localPath = AppDomain.CurrentDomain.BaseDirectory;
+            pathScripts = Path.Combine(localPath, "Scripts");
             scriptName = scheduleTaskName + ".vbs";
             scriptStartServiceFullName = Path.Combine(pathScripts, scriptName);
             filesUpdate = Path.Combine(GlobalProperties.RootDownloadPath, "GaltaRel");
@@ -128,6 +128,7 @@ namespace CalmeNia.Business.AutoUpdate
             catch (Exception ex)
             {
                 EventLogs.Save("CreateScheduleStartupTask: " + ex.Message, EventLogEntryType.Error);
+                throw;
             }
         }
 
@@ -149,6 +150,7 @@ namespace CalmeNia.Business.AutoUpdate
             catch (Exception ex)
             {
                 EventLogs.Save("CreateUpdateScript: " + ex.Message, EventLogEntryType.Error);
+                throw;
             }
         }
     }
