@@ -231,9 +231,12 @@ namespace GaltaRel
                         ServiceManager.StartService();
 
                         // This blocks the UI thread, polling every 100 ms until the service
-                        // reports running.
+                        // reports running, for 30 seconds at most.
+                        var timeout = DateTime.Now.AddSeconds(30);
                         while (!ServiceManager.IsServiceRunning())
                         {
+                            if (DateTime.Now > timeout)
+                                throw new Exception("El servicio no se ha iniciado.\nFavor de reintentar.");
                             System.Threading.Thread.Sleep(100);
                         }
 
@@ -267,9 +270,12 @@ namespace GaltaRel
             {
                 ServiceManager.StartService();
 
-                // This blocks the UI thread until the service reports running.
+                // This blocks the UI thread until the service reports running, for 30 seconds at most.
+                var timeout = DateTime.Now.AddSeconds(30);
                 while (!ServiceManager.IsServiceRunning())
                 {
+                    if (DateTime.Now > timeout)
+                        throw new Exception("El servicio no se ha iniciado.\nFavor de reintentar.");
                     System.Threading.Thread.Sleep(100);
                 }
 
@@ -289,9 +295,13 @@ namespace GaltaRel
             {
                 ServiceManager.StopService();
 
-                // This blocks the UI thread until the service no longer reports running.
+                // This blocks the UI thread until the service no longer reports running, for 30
+                // seconds at most.
+                var timeout = DateTime.Now.AddSeconds(30);
                 while (ServiceManager.IsServiceRunning())
                 {
+                    if (DateTime.Now > timeout)
+                        throw new Exception("El servicio no se ha detenido.\nFavor de reintentar.");
                     System.Threading.Thread.Sleep(100);
                 }
 
