@@ -22,8 +22,7 @@ Public Class CLS_ExecuteProcess
                     DllFile = VersionesBin.Item(0).FileName
                 End If
             End If
-            ' Falls back to Path itself. DllFile is only checked for existence below; the load
-            ' uses Path.
+            ' Falls back to Path itself.
             If String.IsNullOrWhiteSpace(DllFile) Then
                 DllFile = File.FullName
             End If
@@ -43,7 +42,7 @@ Public Class CLS_ExecuteProcess
             Dim ProcessResult As Object = Nothing
             ' Loaded in-process; disposal does not unload the assembly.
             Using AssemblyManager = New CLS_AssemblyManager
-                AssemblyManager.LoadAssembly(Path)
+                AssemblyManager.LoadAssembly(DllFile)
                 ProcessResult = AssemblyManager.ExecuteOption(String.Empty, Parameters)
             End Using
 

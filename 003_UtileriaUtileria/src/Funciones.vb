@@ -23,8 +23,8 @@ Public Class Funciones
                     lvs.Add(FileVersionInfo.GetVersionInfo(fi.FullName))
                 End If
             Next
-            ' FileVersion is compared as text, so "9.0" sorts ahead of "10.0".
-            Return lvs.OrderByDescending(Function(x) x.FileVersion).ToList()
+            ' FileVersion is compared by its numeric parts, so "10.0" sorts ahead of "9.0".
+            Return lvs.OrderByDescending(Function(x) New Version(x.FileMajorPart, x.FileMinorPart, x.FileBuildPart, x.FilePrivatePart)).ToList()
 
         Catch ex As Exception
             ' Callers get a plain Exception holding only the method name and the message.

@@ -63,13 +63,25 @@ Public Class UtileriaTests
     End Sub
 
     <Fact>
-    Public Sub GetVersions_PicksTheVersionedCopies()
+    Public Sub GetVersions_PicksTheVersionedCopiesNewestFirst_AndExecuteProcessLoadsTheChosenOne()
         Dim Folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
-        For Each Name In {"Modulo.dll", "Modulo.v1.2.dll", "Modulo.v1.10.dll", "Otro.v1.0.dll"}
+        For Each Name In {"Modulo.dll", "Otro.v1.0.dll"}
             File.Copy(PlugIn, Path.Combine(Folder, Name))
         Next
-        Dim Names = GetVersions(Path.Combine(Folder, "Modulo.dll")).Select(Function(x) Path.GetFileName(x.FileName)).OrderBy(Function(x) x)
-        Assert.Equal({"Modulo.v1.10.dll", "Modulo.v1.2.dll"}, Names)
+        ' Copies with no CLS_Execute, whose file versions are 9.0.0.0 and 10.0.0.0.
+        For Each Version In {"9.0", "10.0"}
+            Dim Builder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("Modulo" & Version), AssemblyBuilderAccess.Save, Folder)
+            Builder.SetCustomAttribute(New CustomAttributeBuilder(GetType(AssemblyFileVersionAttribute).GetConstructor({GetType(String)}), {Version & ".0.0"}))
+            Builder.DefineVersionInfoResource()
+            Builder.DefineDynamicModule("Modulo", "Modulo.v" & Version & ".dll")
+            Builder.Save("Modulo.v" & Version & ".dll")
+        Next
+        Dim Modulo = Path.Combine(Folder, "Modulo.dll")
+        Assert.Equal({"Modulo.v10.0.dll", "Modulo.v9.0.dll"}, GetVersions(Modulo).Select(Function(x) Path.GetFileName(x.FileName)))
+
+        ' The error names the DLL that was loaded: the newest copy, or the one that Title names.
+        Assert.Contains("Modulo.v10.0.dll", Assert.Throws(Of Exception)(Sub() Call New CLS_ExecuteProcess().ExecuteProcess("", Modulo, "vacio")).Message)
+        Assert.Contains("Modulo.v9.0.dll", Assert.Throws(Of Exception)(Sub() Call New CLS_ExecuteProcess().ExecuteProcess("Modulo.v9.0.dll", Modulo, "vacio")).Message)
         Directory.Delete(Folder, True)
     End Sub
 

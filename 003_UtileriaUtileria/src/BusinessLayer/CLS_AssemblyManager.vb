@@ -28,10 +28,11 @@ Public Class CLS_AssemblyManager
     ''' </summary>
     Public Sub LoadAssembly(ByVal AssemblyPath As String)
         Dim VerifiedAssemblyPath = CLS_AssemblyProxy.VerifyAssemblyPath(AssemblyPath)
-        m_AssemblyProxy = New CLS_AssemblyProxy
-        AddHandler m_AssemblyProxy.OnReceiveFeedBack, AddressOf Assembly_OnReceiveFeedBack
-        m_AssemblyProxy.LoadAssembly(VerifiedAssemblyPath.FullName)
-        ' The file info is stored only after the load succeeds.
+        Dim AssemblyProxy = New CLS_AssemblyProxy
+        AddHandler AssemblyProxy.OnReceiveFeedBack, AddressOf Assembly_OnReceiveFeedBack
+        AssemblyProxy.LoadAssembly(VerifiedAssemblyPath.FullName)
+        ' The proxy and the file info are stored only after the load succeeds.
+        m_AssemblyProxy = AssemblyProxy
         m_AssemblyFileInfo = VerifiedAssemblyPath
     End Sub
     Public Sub LoadAssembly(ByVal NewDomainName As String, ByVal AssemblyPath As String)
@@ -55,17 +56,20 @@ Public Class CLS_AssemblyManager
 
             Dim NewAdEvidence As New Security.Policy.Evidence(AppDomain.CurrentDomain.Evidence)
 
+            ' The domain of an earlier load is unloaded before it is replaced.
+            UnloadAssembly()
             m_AppDomain = System.AppDomain.CreateDomain(Name, NewAdEvidence, newAdSetup)
-            ' Creates the proxy inside the new domain; every call on m_AssemblyProxy from here on
-            ' runs there.
-            m_AssemblyProxy = TryCast(m_AppDomain.CreateInstanceAndUnwrap(Reflection.Assembly.GetExecutingAssembly().FullName, GetType(CLS_AssemblyProxy).FullName), CLS_AssemblyProxy)
+            ' Creates the proxy inside the new domain; every call on the proxy from here on runs
+            ' there.
+            Dim AssemblyProxy = TryCast(m_AppDomain.CreateInstanceAndUnwrap(Reflection.Assembly.GetExecutingAssembly().FullName, GetType(CLS_AssemblyProxy).FullName), CLS_AssemblyProxy)
 
             ' The handler target must be a MarshalByRefObject in this domain so the other domain
             ' can call back into it; this class is neither serializable nor remotable.
-            Dim FeedBackProxy As New CLS_FeedBackProxy(m_AssemblyProxy)
+            Dim FeedBackProxy As New CLS_FeedBackProxy(AssemblyProxy)
             AddHandler FeedBackProxy.OnReceiveFeedBack, AddressOf Assembly_OnReceiveFeedBack
 
-            m_AssemblyProxy.LoadAssembly(VerifiedAssemblyPath.FullName)
+            AssemblyProxy.LoadAssembly(VerifiedAssemblyPath.FullName)
+            m_AssemblyProxy = AssemblyProxy
             m_AssemblyFileInfo = VerifiedAssemblyPath
         Catch ex As Exception
             ' Only the message is kept; the original exception is not attached.
@@ -105,12 +109,12 @@ Public Class CLS_AssemblyManager
             If R IsNot Nothing AndAlso R.GetType() = GetType(String) Then
                 Dim StrR = R.ToString
                 ' Marker prefix written by CLS_AssemblyProxy.ExecuteOption before a serialized
-                ' Response; both literals must stay identical or Response results come back as
-                ' plain strings.
+                ' Response or array of Response; both literals must stay identical or Response
+                ' results come back as plain strings.
                 Dim StrResponse = "[621b604f-8af2-48cc-bcd0-1c26f173b773]"
                 If StrR.StartsWith(StrResponse) Then
                     StrR = StrR.Remove(0, StrResponse.Length)
-                    R = DeserializeObject(StrR, GetType(Response))
+                    R = DeserializeObject(StrR, If(StrR.StartsWith("["), GetType(Response()), GetType(Response)))
                 End If
             End If
 
