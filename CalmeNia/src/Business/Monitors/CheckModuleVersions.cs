@@ -84,12 +84,12 @@ namespace CalmeNia.Business.Monitors
 
                         // Both versions must parse as System.Version, such as "1.2.3"; a malformed
                         // string throws and ends the whole pass for every license.
-                        var current = new Version(iProduct.Version);
+                        var catalogVersion = new Version(iProduct.Version);
 
-                        var productExisted = new Version(productExist.Version);
+                        var installedVersion = new Version(productExist.Version);
 
                         // Comparison is numeric per component, so "1.10" is newer than "1.9".
-                        productExist.HasUpdate = productExisted < current;
+                        productExist.HasUpdate = installedVersion < catalogVersion;
 
                         if (!productExist.HasUpdate)
                             continue;
@@ -170,14 +170,14 @@ namespace CalmeNia.Business.Monitors
         /// </summary>
         private bool HasPermission(string license, ProductInDisk productInDisk)
         {
-            ServiceProducts.Service wUpdateProduct = new ServiceProducts.Service();
-            wUpdateProduct.AuthSoapHdValue = new AuthSoapHd()
+            ServiceProducts.Service wProductsService = new ServiceProducts.Service();
+            wProductsService.AuthSoapHdValue = new AuthSoapHd()
             {
                 UserName = "<SERVICE_USERNAME>",
                 Password = "<SERVICE_PASSWORD>",
             };
             // The service is called again for every product that needs a check.
-            var products = wUpdateProduct.GetProductos(license, 0);
+            var products = wProductsService.GetProductos(license, 0);
 
             //Se valida si el servicio regreso productos para saber si la licencia tiene permisos
             if (products is null)

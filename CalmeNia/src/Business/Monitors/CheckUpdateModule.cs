@@ -1,8 +1,10 @@
 using CalmeNia.Business.ModulesUpdate;
 using CalmeNia.Classes;
 using CalmeNia.Classes.Logs;
+using CalmeNia.Entities.Notification;
 using CalmeNia.Enums;
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.IO;
 using System.IO.Compression;
@@ -22,12 +24,12 @@ namespace CalmeNia.Business.Monitors
             try
             {
                 Thread.Sleep(1000);
-                Instances save = new Instances();
+                Instances instances = new Instances();
 
                 FileLog.Save("Actualizador de modulos ");
 
                 var ProductsInDiskRepository = new ProductsInDisk();
-                System.Collections.Generic.List<bool> downloadedAll = new System.Collections.Generic.List<bool>();
+                List<bool> upToDate = new List<bool>();
 
                 foreach (var license in GlobalProperties.Licenses)
                 {
@@ -44,7 +46,7 @@ namespace CalmeNia.Business.Monitors
                                 FileLog.Save("Descargando [" + productInDisk.Name + "]", "CheckUpdateModule");
                                 using (WebClient client = new WebClient())
                                 {
-                                    client.DownloadFileCompleted += new System.ComponentModel.AsyncCompletedEventHandler(Client_DownloadFileCompleted);
+                                    client.DownloadFileCompleted += new AsyncCompletedEventHandler(Client_DownloadFileCompleted);
                                     client.DownloadProgressChanged += new DownloadProgressChangedEventHandler(Client_DownloadProgressChanged);
                                     client.DownloadFileTaskAsync(productInDisk.DownloadURL, destinationFullName).GetAwaiter().GetResult();
 
@@ -77,13 +79,13 @@ namespace CalmeNia.Business.Monitors
                                 ProductsInDiskRepository.Save(productsInDisks, license);
                             }
 
-                            var Instances_ = save.Deserialize();
-                            var modulesInDisk = new UpdateNotification();
+                            var installations = instances.Deserialize();
+                            var updateNotification = new UpdateNotification();
 
-                            System.Collections.Generic.List<Entities.Notification.UpdateNotificationInfo> DataNoti = null;
-                            string iLicence_ = string.Empty;
-                            downloadedAll.Clear();
-                            foreach (var iInstance in Instances_)
+                            List<UpdateNotificationInfo> notifications = null;
+                            string notificationsLicense = string.Empty;
+                            upToDate.Clear();
+                            foreach (var iInstance in installations)
                             {
                                 var module = iInstance.Modules.Find(x => x.Name.Equals(productInDisk.Name));
                                 try
@@ -93,14 +95,14 @@ namespace CalmeNia.Business.Monitors
                                         continue;
                                     }
 
-                                    downloadedAll.Add(productInDisk.Version == module.Version);
+                                    upToDate.Add(productInDisk.Version == module.Version);
 
                                     if (!module.ProcessStatus.Equals(ProcessStatus.STOPED))
                                     {
                                         if (!module.ProcessStatus.Equals(ProcessStatus.UPDATED))
                                         {
                                             module.ProcessStatus = ProcessStatus.UPDATE;
-                                            save.Save(Instances_);
+                                            instances.Save(installations);
                                         }
                                     }
                                     if (module.ProcessStatus.Equals(ProcessStatus.STOPED))
@@ -110,22 +112,22 @@ namespace CalmeNia.Business.Monitors
 
                                         module.ProcessStatus = ProcessStatus.UPDATED;
                                         module.Version = productInDisk.Version;
-                                        save.Save(Instances_);
+                                        instances.Save(installations);
 
-                                        if (string.IsNullOrWhiteSpace(iLicence_) || iLicence_ != iInstance.License)
+                                        if (string.IsNullOrWhiteSpace(notificationsLicense) || notificationsLicense != iInstance.License)
                                         {
-                                            iLicence_ = iInstance.License;
-                                            DataNoti = modulesInDisk.Deserialize(iLicence_);
+                                            notificationsLicense = iInstance.License;
+                                            notifications = updateNotification.Deserialize(notificationsLicense);
                                         }
 
-                                        if (DataNoti.Any())
+                                        if (notifications.Any())
                                             foreach (var iModule in iInstance.Modules)
                                             {
-                                                var noti = DataNoti.Find(x => x.ModuleName.Equals(module.Name));
-                                                if (noti != null)
+                                                var notification = notifications.Find(x => x.ModuleName.Equals(module.Name));
+                                                if (notification != null)
                                                 {
-                                                    DataNoti.Remove(noti);
-                                                    modulesInDisk.Save(DataNoti, iLicence_);
+                                                    notifications.Remove(notification);
+                                                    updateNotification.Save(notifications, notificationsLicense);
                                                     break;
                                                 }
                                             }
@@ -137,7 +139,7 @@ namespace CalmeNia.Business.Monitors
                                 }
                             }
 
-                            if (downloadedAll.Count == downloadedAll.Count(x => x))
+                            if (upToDate.Count == upToDate.Count(x => x))
                             {
                                 productInDisk.HasUpdate = false;
                             }

@@ -17,13 +17,13 @@ namespace CalmeNia.Business.Monitors
             try
             {
                 var repository = new Persistence.ProductsInDisk();
-                var model = repository.Deserialize().Find(x => x.Name.Equals(serviceName, StringComparison.OrdinalIgnoreCase));
+                var product = repository.Deserialize().Find(x => x.Name.Equals(serviceName, StringComparison.OrdinalIgnoreCase));
 
-                if (model != null)
+                if (product != null)
                 {
-                    var _serviceVersion = new Version(GlobalProperties.ServiceModule.Version);
-                    var _modelVersion = new Version(model.Version);
-                    if (_serviceVersion < _modelVersion)
+                    var serviceVersion = new Version(GlobalProperties.ServiceModule.Version);
+                    var productVersion = new Version(product.Version);
+                    if (serviceVersion < productVersion)
                     {
                         GlobalProperties.ServiceStatus = Enums.ServiceStatus.UPDATE;
                     }
