@@ -27,7 +27,7 @@ namespace CalmeNia.Business.VerifyModules
             FileFullName = Path.Combine(RootFolder, "Modulos.xml");
         }
 
-        public override List<Entities.Response.Product> GetProducts()
+        public override List<Product> GetProducts()
         {
             try
             {
@@ -50,10 +50,10 @@ namespace CalmeNia.Business.VerifyModules
                     {
                         using (StreamReader reader = new StreamReader(FileFullName))
                         {
-                            XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Entities.Response.Product>));
-                            var data = (List<Entities.Response.Product>)xmlSerializer.Deserialize(reader);
+                            XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Product>));
+                            var data = (List<Product>)xmlSerializer.Deserialize(reader);
 
-                            var result = new List<Entities.Response.Product>();
+                            var result = new List<Product>();
                             foreach (var item in data.GroupBy(x => x.Name))
                             {
                                 result.Add(item.First());
@@ -75,9 +75,9 @@ namespace CalmeNia.Business.VerifyModules
                 throw;
             } 
         }
-        public Entities.Response.Product GetLastVersion(string productName)
+        public Product GetLastVersion(string productName)
         {
-            List<Entities.Response.Product> data = null;
+            List<Product> data;
 
             using (WebClient client = new WebClient())
             {
@@ -91,11 +91,10 @@ namespace CalmeNia.Business.VerifyModules
                 }
             }
 
-            data = new List<Entities.Response.Product>();
             using (StreamReader reader = new StreamReader(FileFullName))
             {
-                XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Entities.Response.Product>));
-                 data = (List<Entities.Response.Product>)xmlSerializer.Deserialize(reader); 
+                XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Product>));
+                 data = (List<Product>)xmlSerializer.Deserialize(reader); 
             }
 
             var LastVersions = data.Where(x => x.Name.ToUpper().Equals(productName.ToUpper()))
@@ -103,9 +102,9 @@ namespace CalmeNia.Business.VerifyModules
 
             return LastVersions.LastOrDefault();
         }
-        public Entities.Response.Product GetProduct(Module module)
+        public Product GetProduct(Module module)
         {
-            List<Entities.Response.Product> data = null;
+            List<Product> data;
 
             using (WebClient client = new WebClient())
             {
@@ -119,11 +118,10 @@ namespace CalmeNia.Business.VerifyModules
                 }
             }
 
-            data = new List<Entities.Response.Product>();
             using (StreamReader reader = new StreamReader(FileFullName))
             {
-                XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Entities.Response.Product>));
-                data = (List<Entities.Response.Product>)xmlSerializer.Deserialize(reader);
+                XmlSerializer xmlSerializer = new XmlSerializer(typeof(List<Product>));
+                data = (List<Product>)xmlSerializer.Deserialize(reader);
             }
 
             return data.Find(x => x.Name.ToUpper().Equals(module.Name.ToUpper()) && x.Version.Equals(module.Version));
