@@ -17,9 +17,9 @@ namespace CalmeNia.Business.Persistence
 
         public Instances()
         {
-            var wPathCommonDocuments = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
+            var wPathCommonApplicationData = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
 
-            InstallationFilePath = Path.Combine(wPathCommonDocuments, "Minetra", "Updater");
+            InstallationFilePath = Path.Combine(wPathCommonApplicationData, "Minetra", "Updater");
 
             if (!Directory.Exists(InstallationFilePath))
                 Directory.CreateDirectory(InstallationFilePath);
@@ -36,8 +36,8 @@ namespace CalmeNia.Business.Persistence
             {
                 using (StreamWriter writer = new StreamWriter(Path.Combine(InstallationFilePath, fileName)))
                 {
-                    XmlSerializer Serializer = new XmlSerializer(typeof(List<Instance>));
-                    Serializer.Serialize(writer, installations);
+                    XmlSerializer serializer = new XmlSerializer(typeof(List<Instance>));
+                    serializer.Serialize(writer, installations);
                 }
             }
             catch (Exception)
@@ -52,8 +52,8 @@ namespace CalmeNia.Business.Persistence
             {
                 using (StreamWriter writer = new StreamWriter(InstallationFileFullNamePath))
                 {
-                    XmlSerializer Serializer = new XmlSerializer(typeof(List<Instance>));
-                    Serializer.Serialize(writer, installations);
+                    XmlSerializer serializer = new XmlSerializer(typeof(List<Instance>));
+                    serializer.Serialize(writer, installations);
                 }
             }
             catch (Exception)

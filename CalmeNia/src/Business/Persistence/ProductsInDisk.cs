@@ -18,9 +18,9 @@ namespace CalmeNia.Business.Persistence
         private string ProductsFileName = "Productos_Instalados.xml";
         public ProductsInDisk()
         {
-            var wPathCommonDocuments = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
+            var wPathCommonApplicationData = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
 
-            ProductsFilePath = Path.Combine(wPathCommonDocuments, "Minetra", "Updater");
+            ProductsFilePath = Path.Combine(wPathCommonApplicationData, "Minetra", "Updater");
 
             if (!Directory.Exists(ProductsFilePath))
                 Directory.CreateDirectory(ProductsFilePath);
@@ -28,14 +28,14 @@ namespace CalmeNia.Business.Persistence
             ProductsFileFullNamePath = Path.Combine(ProductsFilePath, ProductsFileName);
         }
 
-        public void Save(List<ProductInDisk> installations)
+        public void Save(List<ProductInDisk> products)
         {
             try
             {
                 using (StreamWriter writer = new StreamWriter(ProductsFileFullNamePath))
                 {
-                    XmlSerializer Serializer = new XmlSerializer(typeof(List<ProductInDisk>));
-                    Serializer.Serialize(writer, installations);
+                    XmlSerializer serializer = new XmlSerializer(typeof(List<ProductInDisk>));
+                    serializer.Serialize(writer, products);
                 }
             }
             catch (Exception)

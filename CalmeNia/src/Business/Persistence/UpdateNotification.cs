@@ -18,9 +18,9 @@ namespace CalmeNia.Business.Persistence
         private string FileName = "Notificaciones.xml";
         public UpdateNotification()
         {
-            var wPathCommonDocuments = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
+            var wPathCommonApplicationData = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
 
-            FilePath = Path.Combine(wPathCommonDocuments, "Minetra", "Updater", "Notificactions");
+            FilePath = Path.Combine(wPathCommonApplicationData, "Minetra", "Updater", "Notificactions");
 
             if (!Directory.Exists(FilePath))
                 Directory.CreateDirectory(FilePath);
@@ -56,8 +56,8 @@ namespace CalmeNia.Business.Persistence
             {
                 using (StreamWriter writer = new StreamWriter(FileFullNamePath))
                 {
-                    XmlSerializer Serializer = new XmlSerializer(typeof(List<UpdateNotificationInfo>));
-                    Serializer.Serialize(writer, updateNotifications);
+                    XmlSerializer serializer = new XmlSerializer(typeof(List<UpdateNotificationInfo>));
+                    serializer.Serialize(writer, updateNotifications);
                 }
             }
             catch (Exception)
@@ -70,18 +70,11 @@ namespace CalmeNia.Business.Persistence
         {
             try
             {
-                try
-                {
-                    string FilePathLicense = Path.Combine(FilePath, license);
+                string FilePathLicense = Path.Combine(FilePath, license);
 
-                    FileFullNamePath = Path.Combine(FilePathLicense, FileName);
+                FileFullNamePath = Path.Combine(FilePathLicense, FileName);
 
-                    return Deserialize();
-                }
-                catch (Exception)
-                {
-                    throw;
-                }
+                return Deserialize();
             }
             catch (Exception)
             {
