@@ -161,22 +161,22 @@ namespace CalmeNia.Business.ModulesUpdate
         {
             try
             {
-                var producInDisk = _ProductsInDisk.Deserialize(_License).Find(x => x.Name.Equals(module.Name, StringComparison.OrdinalIgnoreCase));
+                var productInDisk = _ProductsInDisk.Deserialize(_License).Find(x => x.Name.Equals(module.Name, StringComparison.OrdinalIgnoreCase));
 
                 // A module whose stored entry has ExecuteCHK false skips both check runs.
-                if (!producInDisk.ExecuteCHK)
+                if (!productInDisk.ExecuteCHK)
                     return;
 
-                string ExistDLL = Path.Combine(module.FilesPath, module.Name.Replace(" ", "") + "Core.dll");
+                string CoreDll = Path.Combine(module.FilesPath, module.Name.Replace(" ", "") + "Core.dll");
                 string Comando = string.Empty;
-                string Base = "";
-                CLS_ExecuteProcess CLS_ExecuteProcess = new CLS_ExecuteProcess();
+                string Title = "";
+                CLS_ExecuteProcess executeProcess = new CLS_ExecuteProcess();
 
                 Comando = "NASA XXXX CHK";
-                CLS_ExecuteProcess.ExecuteProcess(Base, ExistDLL, Comando);
+                executeProcess.ExecuteProcess(Title, CoreDll, Comando);
 
                 Comando = "NASA XXXX CHK_SATPROCESS_PROJECTS";
-                CLS_ExecuteProcess.ExecuteProcess(Base, ExistDLL, Comando);
+                executeProcess.ExecuteProcess(Title, CoreDll, Comando);
             }
             catch (Exception ex)
             {
@@ -307,9 +307,9 @@ namespace CalmeNia.Business.ModulesUpdate
         {
             try
             {
-                var process = GetProcesses(module, executable);
+                var processes = GetProcesses(module, executable);
 
-                if (process.Count > 0)
+                if (processes.Count > 0)
                     return true;
 
                 return false;
