@@ -33,8 +33,6 @@ namespace GaltaRel
         {
             try
             {
-                Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
-
                 instances = new Instances();
                 installations = instances.Deserialize();
                 UpdateNotificationBAL = new UpdateNotification();
@@ -106,13 +104,13 @@ namespace GaltaRel
 
                 // Notification entries are saved per licence. Installations that share a licence
                 // are merged into one list for that licence.
-                var updateNotificationInfoAll = installations.GroupBy(x => x.License);
+                var installationsByLicense = installations.GroupBy(x => x.License);
 
-                foreach (var iInstallation in updateNotificationInfoAll)
+                foreach (var iLicense in installationsByLicense)
                 {
                     var UpdateNotificationInfoList = new List<UpdateNotificationInfo>();
 
-                    foreach (var instance in iInstallation)
+                    foreach (var instance in iLicense)
                     {
                         foreach (var iModule in instance.Modules)
                         {
@@ -128,7 +126,7 @@ namespace GaltaRel
                     // A licence with no persisted entries causes no Save call at all.
                     if (UpdateNotificationInfoList.Any())
                     {
-                        UpdateNotificationBAL.Save(UpdateNotificationInfoList, iInstallation.Key);
+                        UpdateNotificationBAL.Save(UpdateNotificationInfoList, iLicense.Key);
                     }
                 }
 
