@@ -37,33 +37,31 @@ Public Class CLS_ExecuteProcess
             End If
 
             '-----------------------------------------
-            Dim AppName = IO.Path.GetFileName(Path)
-
-            Dim ProcessResult As Object = Nothing
+            Dim OptionResult As Object = Nothing
             ' Loaded in-process; disposal does not unload the assembly.
             Using AssemblyManager = New CLS_AssemblyManager
                 AssemblyManager.LoadAssembly(DllFile)
-                ProcessResult = AssemblyManager.ExecuteOption(String.Empty, Parameters)
+                OptionResult = AssemblyManager.ExecuteOption(String.Empty, Parameters)
             End Using
 
             ' A Nothing result counts as success and leaves every field at its default.
-            If ProcessResult IsNot Nothing Then
-                Dim Tipo = ProcessResult.GetType
+            If OptionResult IsNot Nothing Then
+                Dim Tipo = OptionResult.GetType
                 ' An empty string means success; any other text is raised as the error message.
                 If Tipo Is GetType(String) Then
-                    Resultado.StringType = ProcessResult
-                    If Not String.IsNullOrWhiteSpace(ProcessResult) Then
-                        Throw New Exception(ProcessResult.ToString.Trim)
+                    Resultado.StringType = OptionResult
+                    If Not String.IsNullOrWhiteSpace(OptionResult) Then
+                        Throw New Exception(OptionResult.ToString.Trim)
                     End If
                 ElseIf Tipo Is GetType(Boolean) Then
-                    Resultado.BoolType = ProcessResult
-                    If Not ProcessResult Then
+                    Resultado.BoolType = OptionResult
+                    If Not OptionResult Then
                         Throw New Exception("El proceso no se ejecutó correctamente.")
                     End If
                 ElseIf Tipo.FullName = GetType(Response).FullName Then
                     ' Serializing and deserializing copies the value into the Response type known
                     ' here.
-                    Dim Response = CType(DeserializeObject(SerializeObject(ProcessResult), GetType(Response)), Response)
+                    Dim Response = CType(DeserializeObject(SerializeObject(OptionResult), GetType(Response)), Response)
                     Resultado.ResponseType = Response
                     If Not Response.OK Then
                         If String.IsNullOrWhiteSpace(Response.Description) Then
@@ -73,14 +71,14 @@ Public Class CLS_ExecuteProcess
                         End If
                     End If
 
-                ElseIf IsNumeric(ProcessResult) Then
+                ElseIf IsNumeric(OptionResult) Then
                     'Para los que usan números
-                    Resultado.intType = ProcessResult
-                    If ProcessResult <> 0 Then
-                        Throw New Exception(String.Format("El proceso no se ejecutó correctamente. código de error: {0}", ProcessResult))
+                    Resultado.intType = OptionResult
+                    If OptionResult <> 0 Then
+                        Throw New Exception(String.Format("El proceso no se ejecutó correctamente. código de error: {0}", OptionResult))
                     End If
                 Else
-                    Throw New Exception(String.Format("Respuesta desconocida: {0}", ProcessResult.ToString))
+                    Throw New Exception(String.Format("Respuesta desconocida: {0}", OptionResult.ToString))
                 End If
             End If
 

@@ -15,16 +15,16 @@ Public Class Funciones
             Dim fileName = versionRegEx.Replace(System.IO.Path.GetFileNameWithoutExtension(fiActual.Name.ToLower()), "")
             Dim fis() = diActual.GetFiles("*.dll").Where(Function(x) x.Name.StartsWith(fileName, StringComparison.OrdinalIgnoreCase)).OrderByDescending(Function(x) x.Name).ToArray()
             Dim FullFileNameRegEx As Regex = New Regex("\w*\.v\d+(\.\d+)+\.dll")
-            Dim lvs = New List(Of FileVersionInfo)
+            Dim Versions = New List(Of FileVersionInfo)
             For Each fi In fis
                 ' FileVersionInfo.ToString() includes the file path, so only files with a .vN.N
                 ' name are kept.
                 If FullFileNameRegEx.IsMatch(FileVersionInfo.GetVersionInfo(fi.FullName).ToString()) Then
-                    lvs.Add(FileVersionInfo.GetVersionInfo(fi.FullName))
+                    Versions.Add(FileVersionInfo.GetVersionInfo(fi.FullName))
                 End If
             Next
             ' FileVersion is compared by its numeric parts, so "10.0" sorts ahead of "9.0".
-            Return lvs.OrderByDescending(Function(x) New Version(x.FileMajorPart, x.FileMinorPart, x.FileBuildPart, x.FilePrivatePart)).ToList()
+            Return Versions.OrderByDescending(Function(x) New Version(x.FileMajorPart, x.FileMinorPart, x.FileBuildPart, x.FilePrivatePart)).ToList()
 
         Catch ex As Exception
             ' Callers get a plain Exception holding only the method name and the message.
@@ -33,7 +33,7 @@ Public Class Funciones
     End Function
 
     Public Shared Function RemoveSpecialCharacters(Str As String) As String
-        Dim RegList As String = String.Empty
+        Dim CleanStr As String = String.Empty
         Try
 
             If Not IsDBNull(Str) Then
@@ -43,17 +43,17 @@ Public Class Funciones
                     Dim bytes As Byte() = Encoding.GetEncoding("ISO-8859-8").GetBytes(Str)
                     ' Bytes re-read as UTF-8 can turn non-ASCII characters into replacement
                     ' characters, which the next step drops.
-                    Dim str4 As String = Encoding.UTF8.GetString(bytes)
+                    Dim Utf8Str As String = Encoding.UTF8.GetString(bytes)
 
                     ' Le quitamos el BOM y dejamos únicamente los carácteres de la A a la Z y los números del 0 al 9
                     Dim rgx As Regex = New Regex("[^a-zA-Z0-9_]")
-                    RegList = rgx.Replace(str4, String.Empty)
+                    CleanStr = rgx.Replace(Utf8Str, String.Empty)
                 End If
             End If
         Catch ex As Exception
             Throw New Exception(String.Format("RemoveSpecialCharacters: {0}", ex.Message))
         End Try
-        Return RegList
+        Return CleanStr
     End Function
 
     Public Shared Function SerializeObject(Obj As Object) As String

@@ -219,7 +219,7 @@ Public Class CLS_AssemblyManager
         End Function
         Public Sub VerifyAssemblyRequirements()
             Dim ExecuteType = GetClsExecuteType()
-            Dim ExecuteMethod = GetDefaultMethodInfo(ExecuteType)
+            GetDefaultMethodInfo(ExecuteType)
         End Sub
         Public Function ExecuteOption(ByVal Key As String, ByVal Params As String) As Object
             Dim ExecuteType = GetClsExecuteType()
