@@ -32,7 +32,7 @@ namespace CalmeNia.Business.AutoUpdate
             pathScripts = Path.Combine(localPath, "Scripts");
             scriptName = scheduleTaskName + ".vbs";
             scriptStartServiceFullName = Path.Combine(pathScripts, scriptName);
-            filesUpdate = Path.Combine(GlobalProperties.RootDownloadPath, "GaltaRel");
+            filesUpdate = Path.Combine(GlobalProperties.RootDownloadPath, GlobalProperties.ServiceModule.Name);
             
             // CreateDirectory already tolerates an existing folder; the check only skips the call.
             if (!Directory.Exists(pathScripts))
