@@ -111,9 +111,9 @@ Public Class CLS_AssemblyManager
                 ' Marker prefix written by CLS_AssemblyProxy.ExecuteOption before a serialized
                 ' Response or array of Response; both literals must stay identical or Response
                 ' results come back as plain strings.
-                Dim StrResponse = "[621b604f-8af2-48cc-bcd0-1c26f173b773]"
-                If StrR.StartsWith(StrResponse) Then
-                    StrR = StrR.Remove(0, StrResponse.Length)
+                Dim ResponseMarker = "[621b604f-8af2-48cc-bcd0-1c26f173b773]"
+                If StrR.StartsWith(ResponseMarker) Then
+                    StrR = StrR.Remove(0, ResponseMarker.Length)
                     R = DeserializeObject(StrR, If(StrR.StartsWith("["), GetType(Response()), GetType(Response)))
                 End If
             End If
@@ -272,13 +272,13 @@ Public Class CLS_AssemblyManager
                 ' String).
                 Dim FeedBackProperty = ExecuteType.GetProperty("AssemblyFeedBack")
                 If FeedBackProperty IsNot Nothing Then
-                    Dim CLS_FeedBack = FeedBackProperty.GetValue(ExecuteClassObject, Nothing)
-                    If CLS_FeedBack IsNot Nothing Then
-                        Dim EventInfo = CLS_FeedBack.GetType().GetEvent("OnSendFeedBack")
+                    Dim FeedBackObject = FeedBackProperty.GetValue(ExecuteClassObject, Nothing)
+                    If FeedBackObject IsNot Nothing Then
+                        Dim EventInfo = FeedBackObject.GetType().GetEvent("OnSendFeedBack")
                         If EventInfo IsNot Nothing Then
                             Dim EventHandlerMethod = GetType(CLS_AssemblyProxy).GetMethod("Assembly_OnReceiveFeedBack", BindingFlags.NonPublic Or BindingFlags.Instance)
                             Dim EventHandlerDelegate = [Delegate].CreateDelegate(EventInfo.EventHandlerType, Me, EventHandlerMethod)
-                            EventInfo.AddEventHandler(CLS_FeedBack, EventHandlerDelegate)
+                            EventInfo.AddEventHandler(FeedBackObject, EventHandlerDelegate)
                         End If
                     End If
                 End If
